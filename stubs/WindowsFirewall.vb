@@ -9,7 +9,7 @@ Imports System.Runtime.InteropServices
 
 Public Module FirewallState
     Const POLICY_KEY As String = "SYSTEM\CurrentControlSet\Services\SharedAccess\Parameters\FirewallPolicy"
-    Const RULES_KEY As String = POLICY_KEY & "\FirewallRules"
+    Public Const RULES_KEY As String = POLICY_KEY & "\FirewallRules"
 
     ''' <summary>Reads a value of a key under HKLM and closes the key, so that what another process wrote is seen.</summary>
     Public Function ReadValue(key As String, name As String, defaultValue As Object) As Object
@@ -53,10 +53,11 @@ Public Module FirewallState
         Dim matched = 0
         Using key = Registry.LocalMachine.OpenSubKey(RULES_KEY, True)
             For Each id In key.GetValueNames()
-                Dim rule As New FwRule(CStr(key.GetValue(id)))
+                Dim data = CStr(key.GetValue(id))
+                Dim rule As New FwRule(data)
                 If String.Equals(If(byGroup, rule.Grouping, rule.Name), text, StringComparison.OrdinalIgnoreCase) Then
                     matched += 1
-                    key.SetValue(id, CStr(key.GetValue(id)).Replace("|Active=FALSE|", "|Active=TRUE|"))
+                    key.SetValue(id, data.Replace("|Active=FALSE|", "|Active=TRUE|"))
                 End If
             Next
         End Using

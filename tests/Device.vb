@@ -12,7 +12,6 @@ Imports Microsoft.Win32
 Public Class Device
     Implements IDisposable
 
-    Public Const FirewallRules As String = "SYSTEM\CurrentControlSet\Services\SharedAccess\Parameters\FirewallPolicy\FirewallRules"
     Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static
     Shared ReadOnly KeyHandler As Type = GetType(Registry).Assembly.GetType("Microsoft.Win32.KeyHandler")
     Shared ReadOnly OSVersionField As FieldInfo = GetType(Environment).GetField("os", Hidden)

@@ -75,15 +75,15 @@ Public Class FixTests
             Dim wmiIn = "v2.10|Action=Allow|Active=FALSE|Dir=In|Name=Windows Management Instrumentation (WMI-In)|EmbedCtxt=Windows Management Instrumentation (WMI)|"
             Select Case situation
                 Case "no Remote Administration rule"
-                    Using rules = Registry.LocalMachine.OpenSubKey(Device.FirewallRules, True)
+                    Using rules = Registry.LocalMachine.OpenSubKey(RULES_KEY, True)
                         For Each id In {"RemoteAdmin-In-TCP", "RemoteAdmin-RPCSS-In-TCP", "RemoteAdmin-NP-In-TCP"}
                             rules.DeleteValue(id)
                         Next
                     End Using
                 Case "a disabled block rule"
-                    device.SetValue(Device.FirewallRules, "WMI-WINMGMT-In-TCP", wmiIn.Replace("Allow", "Block"))
+                    device.SetValue(RULES_KEY, "WMI-WINMGMT-In-TCP", wmiIn.Replace("Allow", "Block"))
                 Case "a disabled WMI allow rule"
-                    device.SetValue(Device.FirewallRules, "WMI-WINMGMT-In-TCP", wmiIn)
+                    device.SetValue(RULES_KEY, "WMI-WINMGMT-In-TCP", wmiIn)
             End Select
             Dim form = device.Start()
             Assert.Equal(If(green, form.SUAGreen, form.SUARed), form.FWStatusText.BackColor)
