@@ -5,9 +5,10 @@ Imports Microsoft.Win32
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Puts each test on a fresh copy of the registry seed (stubs/registry), optionally with the Windows version pinned,
-''' and shows SUAForm as the program does. Mono reads MONO_REGISTRY_PATH and the OS version once and caches open
-''' registry keys, so those are reset here; netsh.exe, built beside the tests, is put on PATH.
+''' Puts each test on a fresh copy of the registry seed (stubs/registry), with the Windows version pinned (6.1, Windows 7,
+''' unless the test names another, so no test reads the machine's kernel version), and shows SUAForm as the program
+''' does. Mono reads MONO_REGISTRY_PATH and the OS version once and caches open registry keys, so those are reset here;
+''' netsh.exe, built beside the tests, is put on PATH.
 ''' </summary>
 Public Class Device
     Implements IDisposable
@@ -23,7 +24,7 @@ Public Class Device
         Environment.SetEnvironmentVariable("PATH", AppDomain.CurrentDomain.BaseDirectory & ":" & Environment.GetEnvironmentVariable("PATH"))
     End Sub
 
-    Public Sub New(Optional windowsVersion As String = Nothing)
+    Public Sub New(Optional windowsVersion As String = "6.1")
         Dim copy = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         FileIO.FileSystem.CopyDirectory(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../stubs/registry"), copy)
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", copy)
@@ -31,7 +32,7 @@ Public Class Device
         For Each cache In {"key_to_handler", "dir_to_handler"}
             CType(KeyHandler.GetField(cache, Hidden).GetValue(Nothing), Hashtable).Clear()
         Next
-        If windowsVersion IsNot Nothing Then OSVersionField.SetValue(Nothing, New OperatingSystem(realOS.Platform, New Version(windowsVersion)))
+        OSVersionField.SetValue(Nothing, New OperatingSystem(realOS.Platform, New Version(windowsVersion)))
         logStart = If(File.Exists(LogFile), New FileInfo(LogFile).Length, 0)
     End Sub
 
