@@ -122,12 +122,13 @@ Public Class SUAForm
     'Checks the device's OS and returns a string as to which version of Windows it's running
     Private Function WindowsVersion() As String
         Dim osName As String = ""
-        'Finds OS version of the device running the application. 5.* is WinXP, 6.0 is Vista/Server 2008, 6.1 is Win7, 6.2 is Win8
-        If My.Computer.Info.OSVersion.Contains("5.") Then
+        Dim osVersion As New Version(My.Computer.Info.OSVersion)
+        'Finds OS version of the device running the application. 5.* is WinXP, 6.0 is Vista/Server 2008, 6.1 is Win7, 6.2 and later is Win8
+        If osVersion.Major = 5 Then
             osName = "WinXP"
-        ElseIf My.Computer.Info.OSVersion.Contains("6.0") Or My.Computer.Info.OSVersion.Contains("6.1") Then
+        ElseIf osVersion.Major = 6 And osVersion.Minor <= 1 Then
             osName = "Win7"
-        ElseIf My.Computer.Info.OSVersion.Contains("6.2") Then
+        ElseIf osVersion >= New Version(6, 2) Then
             osName = "Win8"
         End If
         Return osName
@@ -334,6 +335,7 @@ Public Class SUAForm
                 UACStatusText.Text = "LocalAccountTokenFilterPolicy is present"
                 UACStatusText.BackColor = SUAGreen
             End If
+            UACKey.Close()
 
         End If
     End Sub
@@ -690,6 +692,7 @@ Public Class SUAForm
 
         'Write the output to the textBox
         FWStatusText.Text &= fwErrors
+        fwProcess.Dispose()
 
     End Sub
 
@@ -723,6 +726,7 @@ Public Class SUAForm
         While fwProcess.HasExited = False
             LogWithTime(Environment.NewLine & fwProcess.StandardOutput.ReadToEnd())
         End While
+        fwProcess.Dispose()
     End Sub
 
     'Checks user's registry to detect if SFS is enabled

@@ -17,9 +17,11 @@ Public Class FixTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub SetFirewallRulesRunsNetshAndAllowsEveryRule()
-        Using device As New Device()
+    <Theory>
+    <InlineData("6.1")>
+    <InlineData("6.3.9600")>
+    Public Sub SetFirewallRulesRunsNetshAndAllowsEveryRule(windowsVersion As String)
+        Using device As New Device(windowsVersion)
             Dim form = device.Start()
             device.ClickLink()
             device.Click("Set Firewall Rules")
@@ -45,6 +47,7 @@ Public Class FixTests
     <Theory>
     <InlineData("5.1", 0)>
     <InlineData("6.1", 1)>
+    <InlineData("10.0.19045.0", 1)>
     Public Sub DisableSimpleFileSharingWritesForceGuestOnXPOnly(windowsVersion As String, forceGuest As Integer)
         Using device As New Device(windowsVersion)
             Dim form = device.Start()
