@@ -451,43 +451,42 @@ Public Class SUAForm
             Name = Rule.Name
             'The value "ICMP" is specifically set for the specific file and print sharing rule
             If Name = "File and Printer Sharing (Echo Request - ICMPv4-In)" Then
-                ' Action 1 is NET_FW_ACTION_ALLOW. A rule counts against the check only when it is
-                ' an allow rule that is disabled. Enabled is compared with the string "False"
-                ' through late binding.
-                If Rule.Action = 1 And Rule.Enabled = "False" Then
+                ' A rule counts against the check only when it is an allow rule that is disabled.
+                ' Enabled is compared with the string "False" through late binding.
+                If Rule.Action = NET_FW_ACTION_ALLOW And Rule.Enabled = "False" Then
                     ICMP = False
                 End If
             ElseIf Name = "Windows Management Instrumentation (ASync-In)" Then
-                If Rule.Action = 1 And Rule.Enabled = "False" Then
+                If Rule.Action = NET_FW_ACTION_ALLOW And Rule.Enabled = "False" Then
                     WMI = False
                 End If
             ElseIf Name = "Windows Management Instrumentation (WMI-Out)" Then
-                If Rule.Action = 1 And Rule.Enabled = "False" Then
+                If Rule.Action = NET_FW_ACTION_ALLOW And Rule.Enabled = "False" Then
                     WMI = False
                 End If
             ElseIf Name = "Windows Management Instrumentation (WMI-In)" Then
-                If Rule.Action = 1 And Rule.Enabled = "False" Then
+                If Rule.Action = NET_FW_ACTION_ALLOW And Rule.Enabled = "False" Then
                     WMI = False
                 End If
             ElseIf Name = "Windows Management Instrumentation (DCOM-In)" Then
-                If Rule.Action = 1 And Rule.Enabled = "False" Then
+                If Rule.Action = NET_FW_ACTION_ALLOW And Rule.Enabled = "False" Then
                     WMI = False
                 End If
             ElseIf Name = "Remote Administration (NP-In)" Then
                 ' RARPCEP records that any Remote Administration rule exists at all. Without one,
                 ' RA is never reported and plays no part in the colour below.
                 RARPCEP = True
-                If Rule.Action = 1 And Rule.Enabled = "False" Then
+                If Rule.Action = NET_FW_ACTION_ALLOW And Rule.Enabled = "False" Then
                     RA = False
                 End If
             ElseIf Name = "Remote Administration (RPC-EPMAP)" Then
                 RARPCEP = True
-                If Rule.Action = 1 And Rule.Enabled = "False" Then
+                If Rule.Action = NET_FW_ACTION_ALLOW And Rule.Enabled = "False" Then
                     RA = False
                 End If
             ElseIf Name = "Remote Administration (RPC)" Then
                 RARPCEP = True
-                If Rule.Action = 1 And Rule.Enabled = "False" Then
+                If Rule.Action = NET_FW_ACTION_ALLOW And Rule.Enabled = "False" Then
                     RA = False
                 End If
             End If
