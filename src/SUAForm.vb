@@ -536,8 +536,6 @@ Public Class SUAForm
 
     Private Sub FWStatusWinXP()
         LogWithTime("FW: Checking firewall status using WinXP method.")
-        Dim fwStatusFlag = False
-
         Dim fwMgr
         Dim fwStatusString
         Dim RemoteAdminAllowed = True
@@ -701,8 +699,6 @@ Public Class SUAForm
         LogWithTime("FW: Attempting to change FW settings using WinXP method")
         Dim fwProcess As New Process()
         Dim processInfo As New ProcessStartInfo()
-
-        Dim fwErrors As String = ""
 
         ' This uses the older netsh firewall context, since the XP path does not use advfirewall.
         processInfo.Arguments = " firewall set service type=remoteadmin mode=enable"
