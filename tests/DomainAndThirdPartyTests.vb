@@ -1,4 +1,4 @@
-''' <summary>Domain membership and third-party firewalls (jobs 2 and 7).</summary>
+''' <summary>Domain membership and third-party firewalls.</summary>
 Public Class DomainAndThirdPartyTests
     Const Products As String = "SOFTWARE\Microsoft\Wbem\root\{0}\FirewallProduct\{{D68DDC3A-831F-4fae-9E44-DA132C1ACF46}}"
 

@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-''' <summary>The fix buttons and the firewall rules they rest on (jobs 2, 4 to 7).</summary>
+''' <summary>The fix buttons and the firewall rules they rest on.</summary>
 Public Class FixTests
     Const UACKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\policies\system"
     Const LsaKey As String = "SYSTEM\CurrentControlSet\Control\Lsa"

@@ -1,4 +1,4 @@
-''' <summary>Start, status on load, details, log, crash handler and DomainPrompt (jobs 1, 2, 3, 8, 9, 10).</summary>
+''' <summary>Start, status on load, details, log, crash handler and DomainPrompt.</summary>
 Public Class StartTests
 
     <Fact>
