@@ -31,7 +31,7 @@ Public Class DomainAndThirdPartyTests
     <Fact>
     Public Sub XPReadsTheSecurityCenterNamespace()
         Using device As New Device("5.1")
-            device.SetValue("SYSTEM\CurrentControlSet\Services\SharedAccess\Parameters\FirewallPolicy\StandardProfile\RemoteAdminSettings", "Enabled", 1)
+            device.SetValue(XPCurrentProfileKey() & "\RemoteAdminSettings", "Enabled", 1)
             device.SetValue(String.Format(Products, "SecurityCenter"), "displayName", "Contoso Firewall")
             device.SetValue(String.Format(Products, "SecurityCenter"), "enabled", "True")
             Dim form = device.Start()
